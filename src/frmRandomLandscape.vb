@@ -375,8 +375,7 @@ Public Class frmRandomLandscape
 
     Private Function CreateGeoDBWorkspace(ByVal Path As String, ByVal DBName As String) As IWorkspace
         Try
-            Dim t As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
-            Dim WSF As IWorkspaceFactory = Activator.CreateInstance(t)
+            Dim WSF As IWorkspaceFactory = CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory")
             ' Create appends ".gdb" to the name, so callers pass the bare name.
             Dim WSN As IWorkspaceName = WSF.Create(Path, DBName & ".gdb", Nothing, 0)
             Dim N As IName = WSN
@@ -398,7 +397,7 @@ Public Class frmRandomLandscape
             DS.Cursor = C
 
             Dim E As System.Collections.IEnumerator = DS.UniqueValues
-            Marshal.ReleaseComObject(C)
+            If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
             E.MoveNext()
             CurUNIQUERow = E.Current
 
@@ -417,7 +416,7 @@ Public Class frmRandomLandscape
             DS.Cursor = C
 
             E = DS.UniqueValues
-            Marshal.ReleaseComObject(C)
+            If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
 
             Return E
         Catch ex As Exception
@@ -657,7 +656,7 @@ Public Class frmRandomLandscape
                 SetPBValue(Me.PB1, Count, Total)
                 R = RC.NextRow
             End While
-            Marshal.ReleaseComObject(RC)
+            If Marshal.IsComObject(RC) Then Marshal.ReleaseComObject(RC)
 
             'cleanup negatives and zeros
             Rs = {InRandomR}
@@ -702,7 +701,7 @@ Public Class frmRandomLandscape
                 SetPBValue(Me.PB1, Count, Total)
                 R = RC.NextRow
             End While
-            Marshal.ReleaseComObject(RC)
+            If Marshal.IsComObject(RC) Then Marshal.ReleaseComObject(RC)
 
             Return InRandomR
         Catch ex As Exception
@@ -736,7 +735,7 @@ Public Class frmRandomLandscape
                 ToVal = r.Value(ToI)
             End If
 
-            Marshal.ReleaseComObject(c)
+            If Marshal.IsComObject(c) Then Marshal.ReleaseComObject(c)
 
         Catch ex As Exception
             LogError(ex)
@@ -821,7 +820,7 @@ Public Class frmRandomLandscape
                     End If
                     R = C.NextRow
                 End While
-                Marshal.ReleaseComObject(C)
+                If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
             Else
                 ' Without a zone field, the expression built later has no zone test, so this value
                 ' is not used by ReclassifyRandomRaster.
@@ -921,7 +920,7 @@ Public Class frmRandomLandscape
                 ValType = R.Value(i)
             End If
 
-            Marshal.ReleaseComObject(C)
+            If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
 
             If TypeOf ValType Is String Then
                 ' The test value is the first row's own class value, so a working delimiter style
@@ -1133,7 +1132,7 @@ Public Class frmRandomLandscape
                 RCR = C.NextRow
             End While
 
-            Marshal.ReleaseComObject(C)
+            If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
 
             If Me.cboTableWeightField.Text <> "" And CA IsNot Nothing Then
                 'calculate the sum of weights per class in order to process adjustments which
@@ -1156,7 +1155,7 @@ Public Class frmRandomLandscape
                         WA(j) = WT / i
                     End If
                     WT_Total = WT_Total + WT
-                    Marshal.ReleaseComObject(C)
+                    If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
                 Next
             ElseIf CA IsNot Nothing Then 're-set all weights to 1 if the source table doesn't have a weight field
                 j = 0
@@ -1217,7 +1216,7 @@ Public Class frmRandomLandscape
                 Next
             End If
 
-            Marshal.ReleaseComObject(C)
+            If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
 
         Catch ex As Exception
             LogError(ex)
