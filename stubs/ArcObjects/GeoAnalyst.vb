@@ -9,7 +9,7 @@ Imports ESRI.ArcGIS.Geometry
 Namespace ESRI.ArcGIS.GeoAnalyst
 
     Public Enum esriRasterEnvSettingEnum
-        esriRasterEnvValue = 3
+        esriRasterEnvValue
     End Enum
 
     Public Interface IRasterAnalysisEnvironment

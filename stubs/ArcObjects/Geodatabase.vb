@@ -47,7 +47,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         esriFieldTypeSingle
         esriFieldTypeDouble
         esriFieldTypeString
-        esriFieldTypeOID = 6
+        esriFieldTypeOID
     End Enum
 
     Public Interface IField
