@@ -84,11 +84,12 @@ Namespace ESRI.ArcGIS.GeoAnalyst
             Dim R As Raster = InRaster
             Dim VAT As ITable = R.AttributeTable
             Dim FI As Integer = VAT.Fields.FindField(Field)
+            Dim VI As Integer = VAT.Fields.FindField("Value")
             Dim ByValue As New Dictionary(Of Double, Object)
             Dim C As ICursor = VAT.Search(Nothing, False)
             Dim Row As IRow = C.NextRow
             While Row IsNot Nothing
-                ByValue(Row.Value(VAT.Fields.FindField("Value"))) = Row.Value(FI)
+                ByValue(Row.Value(VI)) = Row.Value(FI)
                 Row = C.NextRow
             End While
             Dim Names As List(Of Object) = ByValue.Values.Where(Function(V) TypeOf V Is String).Distinct.OrderBy(Function(V) V).ToList

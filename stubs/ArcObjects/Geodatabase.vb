@@ -178,8 +178,8 @@ Namespace ESRI.ArcGIS.Geodatabase
         ' are bracketed first.
         Private Function Rows(ByVal QueryFilter As IQueryFilter) As DataRow()
             If QueryFilter Is Nothing Then Return _Data.Select()
-            Return _Data.Select(Regex.Replace(QueryFilter.WhereClause, "'[^']*'|""([^""]*)""", _
-                Function(M) If(M.Groups(1).Success, "[" & M.Groups(1).Value & "]", M.Value))).OrderBy(Function(R) _Data.Rows.IndexOf(R)).ToArray
+            Return _Data.Rows.Cast(Of DataRow).Intersect(_Data.Select(Regex.Replace(QueryFilter.WhereClause, "'[^']*'|""([^""]*)""", _
+                Function(M) If(M.Groups(1).Success, "[" & M.Groups(1).Value & "]", M.Value)))).ToArray
         End Function
 
         Public Function Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean) As ICursor Implements ITable.Search
