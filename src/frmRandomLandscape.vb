@@ -501,6 +501,7 @@ Public Class frmRandomLandscape
             ' The folder must exist before the log is opened, because MakeOutputMessageFile writes
             ' log.txt into tbxDir.Text, which now points at the new folder.
             Folder = UniqueFolder() 'make a unique folder in the users's selected parent output directory
+            If Folder = "" Then Exit Sub
             Me.tbxDir.Text = Folder
             System.Windows.Forms.Application.DoEvents()
 
@@ -599,6 +600,7 @@ Public Class frmRandomLandscape
 
         Catch ex As Exception
             LogError(ex)
+            If _MessageStreamWriter IsNot Nothing Then _MessageStreamWriter.Close()
         End Try
     End Sub
 
@@ -784,9 +786,9 @@ Public Class frmRandomLandscape
         Try
             Buf = ""
             If Me.cboRasterZoneField.Text <> "" Then
-                Buf = "[TempR] = Con(([R1] == " & Zone & ") AND ([R2] >= " & FromVal & ") AND ([R2] < " & ToVal & "), " & ReclassVal & ", [R2])"
+                Buf = "[TempR] = Con(([R1] == " & Zone & ") AND ([R2] >= " & FromVal.ToString(Globalization.CultureInfo.InvariantCulture) & ") AND ([R2] < " & ToVal.ToString(Globalization.CultureInfo.InvariantCulture) & "), " & ReclassVal & ", [R2])"
             Else
-                Buf = "[TempR] = Con(([R2] >= " & FromVal & ") AND ([R2] < " & ToVal & "), " & ReclassVal & ", [R2])"
+                Buf = "[TempR] = Con(([R2] >= " & FromVal.ToString(Globalization.CultureInfo.InvariantCulture) & ") AND ([R2] < " & ToVal.ToString(Globalization.CultureInfo.InvariantCulture) & "), " & ReclassVal & ", [R2])"
             End If
             ' Widens the upper bound so a value of exactly 0 is included in the final range. For
             ' example, zone 3, ID 5, from -1 to -0.75 gives "[TempR] = Con(([R1] == 3) AND ([R2]
@@ -1154,7 +1156,7 @@ Public Class frmRandomLandscape
                         ' filters the rest out.
                         WA(j) = WT / i
                     End If
-                    WT_Total = WT_Total + WT
+                    WT_Total = WT_Total + WA(j)
                     If Marshal.IsComObject(C) Then Marshal.ReleaseComObject(C)
                 Next
             ElseIf CA IsNot Nothing Then 're-set all weights to 1 if the source table doesn't have a weight field
@@ -1184,8 +1186,8 @@ Public Class frmRandomLandscape
                         FA(j) = WA_Start
                     End If
                     ' The last class always ends at 0 whatever its weight, so it takes whatever
-                    ' span the earlier classes leave. WA holds the mean weight per class, while
-                    ' WT_Total sums every row's weight.
+                    ' span the earlier classes leave. WA holds the mean weight per class, and
+                    ' WT_Total sums those means.
                     If j = CA.Length - 1 Then
                         LTA(j) = 0
                     Else

@@ -12,14 +12,14 @@ Public Class RandomLandscapeTests
     Private _Form As GarriTro.frmRandomLandscape
 
     ' A 4 x 3 mask with one NoData cell and zones 1 North, 2 South and 3 East, which has no rows
-    ' in the table; Sand has weight 0.
+    ' in the table; Forest has a row in North and in South; Sand has weight 0.
     Public Sub New()
         File.WriteAllText(Path.Combine(_Dir, "zones.asc"), "ncols 4" & vbLf & "nrows 3" & vbLf & "xllcorner 0" & vbLf & "yllcorner 0" & vbLf &
                           "cellsize 10" & vbLf & "NODATA_value -9999" & vbLf & "-9999 1 1 2" & vbLf & "1 1 2 2" & vbLf & "3 3 2 2" & vbLf)
         File.WriteAllText(Path.Combine(_Dir, "zones.vat.csv"), "Value,NAME" & vbLf & "1,North" & vbLf & "2,South" & vbLf & "3,East" & vbLf)
         File.WriteAllText(Path.Combine(_Dir, "zones.prj"), "PROJCS[""Test""]")
         File.WriteAllText(Path.Combine(_Dir, "classes.csv"), "Zone,Class,Code,Weight" & vbLf & "North,Forest,1,1.0" & vbLf &
-                          "North,Water,2,3.0" & vbLf & "South,Grass,3,2.0" & vbLf & "South,Sand,4,0" & vbLf)
+                          "North,Water,2,3.0" & vbLf & "South,Grass,3,2.0" & vbLf & "South,Sand,4,0" & vbLf & "South,Forest,5,3.0" & vbLf)
         _App = ArcMap.Load({Path.Combine(_Dir, "zones.asc"), Path.Combine(_Dir, "classes.csv")})
         OpenTool()
     End Sub
@@ -116,9 +116,18 @@ Public Class RandomLandscapeTests
 
     <Fact>
     Public Sub RunWithoutZonesWritesWeightedLandscapesTheirTablesAndTheLog()
-        Dim Folder As String = RunTool("", "Weight", Iterations:=2)
+        ' Under a locale that writes decimals with a comma.
+        Dim Culture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Dim Folder As String
+        Try
+            Folder = RunTool("", "Weight", Iterations:=2)
+        Finally
+            Globalization.CultureInfo.CurrentCulture = Culture
+        End Try
         Assert.Equal("RandomLandscape-1", Path.GetFileName(Folder))
-        Assert.Equal("Forest -1..-0.8333 Water -0.8333..-0.3333 Grass -0.3333..0", Ranges(Folder))
+        ' Forest weighs the mean of its two rows, 2, of a total of 7.
+        Assert.Equal("Forest -1..-0.7143 Water -0.7143..-0.2857 Grass -0.2857..0", Ranges(Folder))
         Dim Classes = Csv(Path.Combine(Folder, "RandomLandscape.gdb", "Reclass.csv"))
         For i As Integer = 1 To 2
             Dim Out As String = Path.Combine(Folder, "RandomLandscape.gdb", "RandomLandscape_" & i)
@@ -144,7 +153,7 @@ Public Class RandomLandscapeTests
     Public Sub RunWithZonesDrawsEachCellFromItsOwnZonesClasses()
         Dim Folder As String = RunTool("NAME", "Weight")
         Dim GDB As String = Path.Combine(Folder, "RandomLandscape.gdb")
-        Assert.Equal("North:Forest -1..-0.75 North:Water -0.75..0 South:Grass -1..0", Ranges(Folder))
+        Assert.Equal("North:Forest -1..-0.75 North:Water -0.75..0 South:Grass -1..-0.6 South:Forest -0.6..0", Ranges(Folder))
         Assert.True(File.Exists(Path.Combine(GDB, "Mask_Zones.asc")))
         Assert.Contains("Warning: zone without matching records in Random Class Table: East", Log())
         Dim Classes = Csv(Path.Combine(GDB, "Reclass.csv"))
@@ -164,9 +173,7 @@ Public Class RandomLandscapeTests
     Public Sub FailingStepLogsErrorWithItsMethod()
         Dim Folder As String = RunTool("NAME", "", "Code")
         Assert.Contains("ERROR" & vbCrLf & "Method:  GetSATCursor", Log())
-        ' The failed run keeps log.txt open, and Mono lets no other handle of this process read it.
-        Dim Cat As Process = Process.Start(New ProcessStartInfo("cat", Path.Combine(Folder, "log.txt")) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Assert.Contains("Method:  GetSATCursor", Cat.StandardOutput.ReadToEnd)
+        Assert.Contains("Method:  GetSATCursor", File.ReadAllText(Path.Combine(Folder, "log.txt")))
     End Sub
 
     <Fact>
