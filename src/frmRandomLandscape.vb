@@ -333,7 +333,7 @@ Public Class frmRandomLandscape
         End Try
     End Sub
 
-    Private Sub tbxOutput_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbxDir.TextChanged
+    Private Sub tbxDir_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbxDir.TextChanged
         Try
             IsOK()
         Catch ex As Exception
