@@ -1099,7 +1099,7 @@ Public Class frmRandomLandscape
             Dim WT_Total As Double = 0
             'get unique class names
             Dim j As Integer
-            Dim CI As Integer = _ReclassT.Fields.FindField("ID")
+            Dim IDI As Integer = _ReclassT.Fields.FindField("ID")
             Dim ZI As Integer = _ReclassT.Fields.FindField("Zone")
             Dim ClassI As Integer = _ReclassT.Fields.FindField("Classification")
             Dim ToI As Integer = _ReclassT.Fields.FindField("Range_To")
@@ -1209,7 +1209,7 @@ Public Class frmRandomLandscape
                 For j = 0 To CA.Length - 1
                     RCRR = _ReclassT.CreateRow
                     'Populate the required fields
-                    RCRR.Value(CI) = RCRR.OID '"ID"
+                    RCRR.Value(IDI) = RCRR.OID '"ID"
                     If ZI <> -1 Then RCRR.Value(ZI) = Zone '"Zone"
                     RCRR.Value(ClassI) = CA(j) '"Classification"
                     RCRR.Value(FromI) = FA(j) '"Range_From"
