@@ -74,14 +74,13 @@ Public Class frmRandomLandscape
                 'Add "rowid" and "count" to skip sets.
                 'populate with usable field names from appropriate raster VAT
                 GetRasterVAT(_ZoneR, _VAT)
-                Dim t As ITable = _VAT
                 Dim skips = New String() {"rowid", "OBJECTID", "COUNT"}
                 Dim FieldTypes = New esriFieldType() {esriFieldType.esriFieldTypeString, _
                                                       esriFieldType.esriFieldTypeInteger, _
                                                       esriFieldType.esriFieldTypeSmallInteger}
                 ' The leading blank entry means "no zone field". Text "" is how the rest of the
                 ' form tests for the unzoned case.
-                PopulateComboWithTableFields(Me.cboRasterZoneField, t, FieldTypes, skips, New String() {""})
+                PopulateComboWithTableFields(Me.cboRasterZoneField, _VAT, FieldTypes, skips, New String() {""})
 
                 If Me.cboRasterZoneField.Items.Count > 0 Then Me.cboRasterZoneField.SelectedIndex = 0
 
